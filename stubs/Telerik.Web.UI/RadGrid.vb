@@ -69,6 +69,7 @@ Public Class RadGrid
     Public ReadOnly Property MasterTableView As GridTableView
     Private ReadOnly columns As New List(Of GridColumn)
     Private table As DataTable
+    Private filteredRows As New List(Of DataRow)
     Private bound As Boolean
 
     Public Sub New()
@@ -101,6 +102,9 @@ Public Class RadGrid
                 RaiseEvent ColumnCreated(Me, New GridColumnCreatedEventArgs With {.Column = column})
                 columns.Add(column)
             Next
+            filteredRows = table.Rows.Cast(Of DataRow).Where(Function(r) columns.All(Function(c) c.CurrentFilterFunction <> GridKnownFunction.Contains OrElse r(c.UniqueName).ToString().Contains(c.FilterValue))).ToList()
+        Else
+            filteredRows = New List(Of DataRow)
         End If
         bound = True
     End Sub
@@ -108,13 +112,12 @@ Public Class RadGrid
     Protected Overrides Sub OnPreRender(e As EventArgs)
         MyBase.OnPreRender(e)
         If Not bound Then Rebind()
-        CurrentPageIndex = Math.Min(CurrentPageIndex, (ShownRows(False).Count - 1) \ PageSize)
+        CurrentPageIndex = Math.Min(CurrentPageIndex, (filteredRows.Count - 1) \ PageSize)
     End Sub
 
     ' The rows that pass every column's filter; those of the current page alone when paged.
     Private Function ShownRows(paged As Boolean) As List(Of DataRow)
-        Dim rows = If(table Is Nothing, New List(Of DataRow), table.Rows.Cast(Of DataRow).Where(Function(r) columns.All(Function(c) c.CurrentFilterFunction <> GridKnownFunction.Contains OrElse r(c.UniqueName).ToString().Contains(c.FilterValue))).ToList())
-        Return If(paged AndAlso AllowPaging, rows.Skip(CurrentPageIndex * PageSize).Take(PageSize).ToList(), rows)
+        Return If(paged AndAlso AllowPaging, filteredRows.Skip(CurrentPageIndex * PageSize).Take(PageSize).ToList(), filteredRows)
     End Function
 
     Protected Overrides ReadOnly Property TagKey As HtmlTextWriterTag
@@ -140,7 +143,7 @@ Public Class RadGrid
         Next
         If rows.Count = 0 Then writer.Write("<tr><td colspan=""{0}"">No records to display.</td></tr>", Math.Max(1, shown.Count))
         writer.Write("</table>")
-        Dim pageCount = (ShownRows(False).Count + PageSize - 1) \ PageSize
+        Dim pageCount = (filteredRows.Count + PageSize - 1) \ PageSize
         For pageNumber = 1 To If(AllowPaging AndAlso pageCount > 1, pageCount, 0)
             writer.Write("<input type=""submit"" name=""{0}$Page"" value=""{1}""{2} />", UniqueID, pageNumber, If(pageNumber = CurrentPageIndex + 1, " class=""rgCurrentPage""", ""))
         Next
