@@ -28,15 +28,15 @@ Partial Class admin_reporting_datareport
             Me.UserGroupLabel.Text = "Passwordstate User Account"
         End If
 
+        Passwordstate.Common.QuerySessionStatus(Page.Request.Url.AbsolutePath)
+
+        litHead.Text = System.Environment.NewLine & Passwordstate.Common.ReturnCSSStyling()
+
+        If Passwordstate.SecurityAdmin.QueryIfSecurityAdminRole("PS Reporting") = False Then
+            Response.Redirect("/error/nonsecurityadmin.aspx", True)
+        End If
+
         If Not Page.IsPostBack Then
-
-            Passwordstate.Common.QuerySessionStatus(Page.Request.Url.AbsolutePath)
-
-            litHead.Text = System.Environment.NewLine & Passwordstate.Common.ReturnCSSStyling()
-
-            If Passwordstate.SecurityAdmin.QueryIfSecurityAdminRole("PS Reporting") = False Then
-                Response.Redirect("/error/nonsecurityadmin.aspx", True)
-            End If
 
             QuerySites()
 
@@ -691,9 +691,9 @@ Partial Class admin_reporting_datareport
             End If
 
 
-            ' validation method to accept any certificate
+            ' validation method to accept only a certificate that the machine trusts
             ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
-            ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As System.Net.Security.SslPolicyErrors) True
+            ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As System.Net.Security.SslPolicyErrors) sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
 
             Dim request As HttpWebRequest = DirectCast(WebRequest.Create(url), HttpWebRequest)
 

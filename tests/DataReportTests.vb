@@ -24,9 +24,16 @@ Public Class DataReportTests
 
     <Fact>
     Public Sub AnAccountWithoutTheReportingRoleIsSentAway()
+        Dim admin As New Browser("admin")
+        admin.Open("/datareport.aspx?ReportID=3")
         For Each account In {"jsmith", "nobody"}
             Dim user As New Browser(account)
             user.Open("/datareport.aspx?ReportID=3")
+            Assert.Equal("/error/nonsecurityadmin.aspx", user.Location.AbsolutePath)
+            ' Nor can it post back the page that an account with the role was shown.
+            user.Html = admin.Html
+            user.Location = admin.Location
+            user.PostBack("ExportButton")
             Assert.Equal("/error/nonsecurityadmin.aspx", user.Location.AbsolutePath)
         Next
     End Sub
@@ -104,6 +111,16 @@ Public Class DataReportTests
         Assert.Equal("/error/error.aspx", admin.Location.AbsolutePath)
         Assert.Contains("(401) Unauthorized", admin.Html)
         Assert.Equal(before + 1, CInt(site.Query("SELECT COUNT(*) FROM DebugInfo")))
+        ' An API whose certificate the machine doesn't trust is not read.
+        site.ServeUntrustedTls(19443)
+        site.Query("UPDATE SystemSettings SET BaseURL = 'https://127.0.0.1:19443'")
+        Dim other As New Browser("admin")
+        Try
+            other.Open("/datareport.aspx?ReportID=6")
+        Finally
+            site.Query("UPDATE SystemSettings SET BaseURL = 'http://127.0.0.1:19100'")
+        End Try
+        Assert.Contains("TrustFailure", other.Html)
     End Sub
 
     <Fact>

@@ -24,6 +24,12 @@ Public Class Site
         Return Run($"sqlite3 '{Folder}/src/App_Data/app.db' ""{sql}""").Trim()
     End Function
 
+    ' Serves TLS on the port, with a certificate of its own that the machine doesn't trust, until the site stops.
+    Public Sub ServeUntrustedTls(port As Integer)
+        Run($"cd '{Folder}/run' && openssl req -x509 -newkey rsa:2048 -nodes -keyout tls.key -out tls.crt -subj /CN=127.0.0.1 -days 1 2>/dev/null && " &
+            $"{{ openssl s_server -accept {port} -cert tls.crt -key tls.key -www >/dev/null 2>&1 & echo $! > tls.pid; }} && sleep 1")
+    End Sub
+
     Private Shared Function Run(command As String) As String
         Dim info As New ProcessStartInfo("bash", "-c " & "'" & command.Replace("'", "'\''") & "'") With {.UseShellExecute = False, .RedirectStandardOutput = True}
         Using process = Diagnostics.Process.Start(info)
