@@ -701,7 +701,6 @@ Partial Class admin_reporting_datareport
             request.Headers.Add("APIKey", ReportingAPIKey)
             request.Headers.Add("Platform", "UI")
             request.Method = "GET"
-            Dim intCounter As Integer = 0
 
             Using response As HttpWebResponse = DirectCast(request.GetResponse(), HttpWebResponse)
 
@@ -710,8 +709,7 @@ Partial Class admin_reporting_datareport
 
                     ' Use the json returned from the api
                     json = reader.ReadToEnd()
-                    Dim jsonString As String = json.ToString()
-                    Dim dataTable As DataTable = JsonConvert.DeserializeObject(Of DataTable)(jsonString)
+                    Dim dataTable As DataTable = JsonConvert.DeserializeObject(Of DataTable)(json)
 
                     If dataTable.Rows.Count > 0 Then
                         RadGrid1.DataSource = dataTable
