@@ -459,28 +459,28 @@ Partial Class admin_reporting_datareport
         Select Case ReportID
 
             Case 1
-                If UsersSecurityGroups.Entries.Count = "0" Then
+                If UsersSecurityGroups.Entries.Count = 0 Then
                     RadGrid1.DataSource = New String() {}
                 Else
                     GetReportFromAPI("1", ReportingAPIKey, "", UsersSecurityGroups.Entries(0).Value.ToString(), "")
                 End If
 
             Case 2 'Checked
-                If UsersSecurityGroups.Entries.Count = "0" Then
+                If UsersSecurityGroups.Entries.Count = 0 Then
                     RadGrid1.DataSource = New String() {}
                 Else
                     GetReportFromAPI("2", ReportingAPIKey, "", UsersSecurityGroups.Entries(0).Value.ToString(), Me.Sites.SelectedValue)
                 End If
 
             Case 3 'Checked
-                If UsersSecurityGroups.Entries.Count = "0" Then
+                If UsersSecurityGroups.Entries.Count = 0 Then
                     GetReportFromAPI("3", ReportingAPIKey, Me.Duration.SelectedValue, "", "", "", "", "")
                 Else
                     GetReportFromAPI("3", ReportingAPIKey, Me.Duration.SelectedValue, UsersSecurityGroups.Entries(0).Value.ToString(), "", "", "", "")
                 End If
 
             Case 4 'Checked
-                If UsersSecurityGroups.Entries.Count = "0" Then
+                If UsersSecurityGroups.Entries.Count = 0 Then
                     GetReportFromAPI("4", ReportingAPIKey, Me.Duration.SelectedValue, "", Me.Sites.SelectedValue)
                 Else
                     GetReportFromAPI("4", ReportingAPIKey, Me.Duration.SelectedValue, UsersSecurityGroups.Entries(0).Value.ToString(), Me.Sites.SelectedValue)
@@ -493,7 +493,7 @@ Partial Class admin_reporting_datareport
                 GetReportFromAPI("6", ReportingAPIKey, "", "", "")
 
             Case 7 'Checked
-                If UsersSecurityGroups.Entries.Count = "0" Then
+                If UsersSecurityGroups.Entries.Count = 0 Then
                     GetReportFromAPI("7", ReportingAPIKey, Me.Duration.SelectedValue, "", Me.Sites.SelectedValue)
                 Else
                     GetReportFromAPI("7", ReportingAPIKey, Me.Duration.SelectedValue, UsersSecurityGroups.Entries(0).Value.ToString(), Me.Sites.SelectedValue)
@@ -577,14 +577,14 @@ Partial Class admin_reporting_datareport
                 GetReportFromAPI("23", ReportingAPIKey, "", "", Me.Sites.SelectedValue)
 
             Case 24 'Checked
-                If UsersSecurityGroups.Entries.Count = "0" Then
+                If UsersSecurityGroups.Entries.Count = 0 Then
                     RadGrid1.DataSource = New String() {}
                 Else
                     GetReportFromAPI("24", ReportingAPIKey, "", UsersSecurityGroups.Entries(0).Value.ToString(), Me.Sites.SelectedValue)
                 End If
 
             Case 25 'Checked
-                If UsersSecurityGroups.Entries.Count = "0" Then
+                If UsersSecurityGroups.Entries.Count = 0 Then
                     RadGrid1.DataSource = New String() {}
                 Else
                     GetReportFromAPI("25", ReportingAPIKey, "", "", Sites.SelectedValue, "", UsersSecurityGroups.Entries(0).Text.ToString())
