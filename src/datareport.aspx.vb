@@ -462,28 +462,28 @@ Partial Class admin_reporting_datareport
                 If UsersSecurityGroups.Entries.Count = 0 Then
                     RadGrid1.DataSource = New String() {}
                 Else
-                    GetReportFromAPI("1", ReportingAPIKey, "", UsersSecurityGroups.Entries(0).Value.ToString(), "")
+                    GetReportFromAPI("1", ReportingAPIKey, "", UsersSecurityGroups.Entries(0).Value, "")
                 End If
 
             Case 2 'Checked
                 If UsersSecurityGroups.Entries.Count = 0 Then
                     RadGrid1.DataSource = New String() {}
                 Else
-                    GetReportFromAPI("2", ReportingAPIKey, "", UsersSecurityGroups.Entries(0).Value.ToString(), Me.Sites.SelectedValue)
+                    GetReportFromAPI("2", ReportingAPIKey, "", UsersSecurityGroups.Entries(0).Value, Me.Sites.SelectedValue)
                 End If
 
             Case 3 'Checked
                 If UsersSecurityGroups.Entries.Count = 0 Then
                     GetReportFromAPI("3", ReportingAPIKey, Me.Duration.SelectedValue, "", "", "", "", "")
                 Else
-                    GetReportFromAPI("3", ReportingAPIKey, Me.Duration.SelectedValue, UsersSecurityGroups.Entries(0).Value.ToString(), "", "", "", "")
+                    GetReportFromAPI("3", ReportingAPIKey, Me.Duration.SelectedValue, UsersSecurityGroups.Entries(0).Value, "", "", "", "")
                 End If
 
             Case 4 'Checked
                 If UsersSecurityGroups.Entries.Count = 0 Then
                     GetReportFromAPI("4", ReportingAPIKey, Me.Duration.SelectedValue, "", Me.Sites.SelectedValue)
                 Else
-                    GetReportFromAPI("4", ReportingAPIKey, Me.Duration.SelectedValue, UsersSecurityGroups.Entries(0).Value.ToString(), Me.Sites.SelectedValue)
+                    GetReportFromAPI("4", ReportingAPIKey, Me.Duration.SelectedValue, UsersSecurityGroups.Entries(0).Value, Me.Sites.SelectedValue)
                 End If
 
             Case 5 'Checked
@@ -496,7 +496,7 @@ Partial Class admin_reporting_datareport
                 If UsersSecurityGroups.Entries.Count = 0 Then
                     GetReportFromAPI("7", ReportingAPIKey, Me.Duration.SelectedValue, "", Me.Sites.SelectedValue)
                 Else
-                    GetReportFromAPI("7", ReportingAPIKey, Me.Duration.SelectedValue, UsersSecurityGroups.Entries(0).Value.ToString(), Me.Sites.SelectedValue)
+                    GetReportFromAPI("7", ReportingAPIKey, Me.Duration.SelectedValue, UsersSecurityGroups.Entries(0).Value, Me.Sites.SelectedValue)
                 End If
 
             Case 8 'Checked
@@ -580,14 +580,14 @@ Partial Class admin_reporting_datareport
                 If UsersSecurityGroups.Entries.Count = 0 Then
                     RadGrid1.DataSource = New String() {}
                 Else
-                    GetReportFromAPI("24", ReportingAPIKey, "", UsersSecurityGroups.Entries(0).Value.ToString(), Me.Sites.SelectedValue)
+                    GetReportFromAPI("24", ReportingAPIKey, "", UsersSecurityGroups.Entries(0).Value, Me.Sites.SelectedValue)
                 End If
 
             Case 25 'Checked
                 If UsersSecurityGroups.Entries.Count = 0 Then
                     RadGrid1.DataSource = New String() {}
                 Else
-                    GetReportFromAPI("25", ReportingAPIKey, "", "", Sites.SelectedValue, "", UsersSecurityGroups.Entries(0).Text.ToString())
+                    GetReportFromAPI("25", ReportingAPIKey, "", "", Sites.SelectedValue, "", UsersSecurityGroups.Entries(0).Text)
                 End If
 
             Case 26 'Checked
@@ -725,13 +725,13 @@ Partial Class admin_reporting_datareport
 
         Catch ex As Exception
             ' Redirect to error page if this is detected...
-            If ex.Message.ToString().Contains("TLS secure channel") Or ex.Message.ToString().Contains("because they do not possess a common algorithm") Or ex.Message.ToString().Contains("underlying connection was closed") Then
-                Passwordstate.Common.AddDebugInfoDataNoRedirect("General Error", "Error Code = " & ex.Message.ToString() & ", StackTrace = " & ex.StackTrace.ToString(), "Error")
+            If ex.Message.Contains("TLS secure channel") Or ex.Message.Contains("because they do not possess a common algorithm") Or ex.Message.Contains("underlying connection was closed") Then
+                Passwordstate.Common.AddDebugInfoDataNoRedirect("General Error", "Error Code = " & ex.Message & ", StackTrace = " & ex.StackTrace, "Error")
                 Response.Redirect("/error/tlserror.aspx")
             Else
-                HttpContext.Current.Session("ErrorCode") = ex.Message.ToString()
-                HttpContext.Current.Session("stacktrace") = ex.StackTrace.ToString()
-                Passwordstate.Common.AddDebugInfoData("General Error", "Please ask your Passwordstate Security Administrator to check if the 'Base URL' field is correct on the screen Administratiom -> System Settings -> Miscellaneous tab. Error Code = " & ex.Message.ToString() & ", StackTrace = " & ex.StackTrace.ToString(), "Error")
+                HttpContext.Current.Session("ErrorCode") = ex.Message
+                HttpContext.Current.Session("stacktrace") = ex.StackTrace
+                Passwordstate.Common.AddDebugInfoData("General Error", "Please ask your Passwordstate Security Administrator to check if the 'Base URL' field is correct on the screen Administratiom -> System Settings -> Miscellaneous tab. Error Code = " & ex.Message & ", StackTrace = " & ex.StackTrace, "Error")
             End If
         End Try
 
