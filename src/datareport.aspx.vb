@@ -362,7 +362,7 @@ Partial Class admin_reporting_datareport
                 End If
 
                 L.Value = r("PasswordListID")
-                L.ToolTip = r("Description") & Chr(13) & "(Tree Path = " & r("TreePath").ToString() & ")"
+                L.ToolTip = r("Description") & vbCr & "(Tree Path = " & r("TreePath").ToString() & ")"
 
                 If r("ImageFileName").ToString() = "" Then
                     L.ImageUrl = "/images/bullet_key.png"
@@ -697,7 +697,7 @@ Partial Class admin_reporting_datareport
 
             Dim request As HttpWebRequest = DirectCast(WebRequest.Create(url), HttpWebRequest)
 
-            request.Timeout = -1
+            request.Timeout = Threading.Timeout.Infinite
             request.Headers.Add("APIKey", ReportingAPIKey)
             request.Headers.Add("Platform", "UI")
             request.Method = "GET"
