@@ -324,16 +324,16 @@ Partial Class admin_reporting_datareport
 
         Next
 
-        Dim item2 As New RadComboBoxItem
-        item2.Text = "-- All Site Locations --"
-        item2.Value = ""
-        item2.Selected = True
-        Me.Sites.Items.Insert(0, item2)
+        Dim AllSitesItem As New RadComboBoxItem
+        AllSitesItem.Text = "-- All Site Locations --"
+        AllSitesItem.Value = ""
+        AllSitesItem.Selected = True
+        Me.Sites.Items.Insert(0, AllSitesItem)
 
-        Dim item3 As New RadComboBoxItem
-        item3.Text = "Internal"
-        item3.Value = "0"
-        Me.Sites.Items.Insert(1, item3)
+        Dim InternalItem As New RadComboBoxItem
+        InternalItem.Text = "Internal"
+        InternalItem.Value = "0"
+        Me.Sites.Items.Insert(1, InternalItem)
 
         Me.Sites.DataBind()
 
@@ -534,12 +534,12 @@ Partial Class admin_reporting_datareport
                 Dim CheckedItems As IList(Of RadComboBoxItem) = PasswordListComboBox.CheckedItems
 
                 If CheckedItems.Count <> 0 Then
-                    For Each Items As RadComboBoxItem In CheckedItems
+                    For Each CheckedItem As RadComboBoxItem In CheckedItems
 
                         If i <> CheckedItems.Count Then
-                            sb.Append(Items.Value & ",")
+                            sb.Append(CheckedItem.Value & ",")
                         Else
-                            sb.Append(Items.Value)
+                            sb.Append(CheckedItem.Value)
                         End If
 
                         i = i + 1
